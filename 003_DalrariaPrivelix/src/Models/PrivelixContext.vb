@@ -1,0 +1,18 @@
+Imports System.Data.Entity
+
+Namespace Models
+    Public Class PrivelixContext
+        Inherits DbContext
+
+        Public Sub New()
+            ' The connection string is looked up by the name DefaultConnection in the application
+            ' configuration.
+            MyBase.New("DefaultConnection")
+        End Sub
+
+        Public Property News As DbSet(Of NewsItem)
+        Public Property Pages As DbSet(Of Page)
+        Public Property Snippets As DbSet(Of Snippet)
+        Public Property Thumbnails As DbSet(Of Thumbnail)
+    End Class
+End Namespace

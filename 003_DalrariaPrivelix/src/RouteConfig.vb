@@ -1,0 +1,22 @@
+Imports System.Web.Mvc
+Imports System.Web.Routing
+
+Public Module RouteConfig
+    Public Sub RegisterRoutes(ByVal routes As RouteCollection)
+        routes.IgnoreRoute("{resource}.axd/{*pathInfo}")
+
+        routes.MapRoute(
+            name:="Default",
+            url:="{controller}/{action}/{id}",
+            defaults:=New With {.controller = "Pages", .action = "Index", .id = UrlParameter.Optional}
+        )
+
+        ' This catch-all must stay last. It matches every path, so any route registered after
+        ' it would never be reached.
+        routes.MapRoute(
+            "Pages",
+            "{*path}",
+            New With {.controller = "Pages", .action = "Index"}
+        )
+    End Sub
+End Module
