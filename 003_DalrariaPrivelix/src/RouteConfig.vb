@@ -8,7 +8,7 @@ Public Module RouteConfig
         routes.MapRoute(
             name:="Default",
             url:="{controller}/{action}/{id}",
-            defaults:=New With {.controller = "Pages", .action = "Index", .id = UrlParameter.Optional}
+            defaults:=New With {.controller = "Home", .action = "Index", .id = UrlParameter.Optional}
         )
 
         ' This catch-all must stay last. It matches every path, so any route registered after
@@ -16,7 +16,7 @@ Public Module RouteConfig
         routes.MapRoute(
             "Pages",
             "{*path}",
-            New With {.controller = "Pages", .action = "Index"}
+            New With {.controller = "Home", .action = "Index"}
         )
     End Sub
 End Module

@@ -22,7 +22,7 @@ Namespace Helpers
             Dim result As TagBuilder = New TagBuilder("ul")
             With result
                 .MergeAttributes(New RouteValueDictionary(htmlAttributes))
-                For Each year In years
+                For Each year As Integer In years
                     ' Each year adds one li in the order given, so the list keeps the caller's
                     ' order (newest first in ArchiveController).
                     .InnerHtml += BuildLi(year, currentYear)
