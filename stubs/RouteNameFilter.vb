@@ -1,14 +1,8 @@
 ' Stand-in for IIS's case-insensitive file system: on this host MVC finds views by the URL's casing
-' (/about -> ~/Views/about/Index.vbhtml). Before each action this global filter sets the route values
+' (/about -> ~/Views/about/Index.vbhtml). Before each action this global filter (registered by MonoHost) sets the route values
 ' "controller" and "action" to the names the code declares, so every casing finds the view.
-<Assembly: PreApplicationStartMethod(GetType(Dalraria.Privelix.RouteNameFilter), "Register")>
-
 Public Class RouteNameFilter
     Inherits ActionFilterAttribute
-
-    Public Shared Sub Register()
-        GlobalFilters.Filters.Add(New RouteNameFilter)
-    End Sub
 
     Public Overrides Sub OnActionExecuting(ByVal filterContext As ActionExecutingContext)
         Dim values = filterContext.RouteData.Values

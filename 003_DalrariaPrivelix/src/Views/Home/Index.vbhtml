@@ -1,3 +1,1 @@
-@ModelType Dalraria.Privelix.Models.Page
-<h1>@Model.Title</h1>
-@Html.Raw(Model.Text)
+@Html.Partial("Page")

@@ -1,0 +1,1 @@
+@Html.Partial("Page")

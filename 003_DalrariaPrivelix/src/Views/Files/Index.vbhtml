@@ -1,0 +1,4 @@
+@Code
+    ViewBag.Title = "Файлы"
+End Code
+<h1>@ViewBag.Title</h1>

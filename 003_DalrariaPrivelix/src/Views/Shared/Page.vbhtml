@@ -1,0 +1,3 @@
+@ModelType Dalraria.Privelix.Models.Page
+<h1>@Model.Title</h1>
+@Html.Raw(Model.Text)
