@@ -1,16 +1,63 @@
+Imports System.Net
+Imports System.Text.RegularExpressions
+
 Public Class PageTests
 
-    <Fact>
-    Sub HomePageShowsItsOwnRecordAndReusesIt()
+    <Theory>
+    <InlineData("/", "home", "index")>
+    <InlineData("/about", "about", "index")>
+    <InlineData("/about/contacts", "about", "contacts")>
+    Sub EachPageShowsItsOwnRecordAndReusesIt(ByVal path As String, ByVal controllerName As String, ByVal actionName As String)
         Using site As New Site, db As New PrivelixContext
-            site.Text("/")
-            Dim title = "Home " & Guid.NewGuid.ToString
-            Dim record = db.Pages.Single(Function(m) m.ControllerName = "home" And m.ActionName = "index")
+            site.Text(path)
+            Dim title = "Page " & Guid.NewGuid.ToString
+            Dim record = db.Pages.Single(Function(m) m.ControllerName = controllerName And m.ActionName = actionName)
             record.Title = title
             db.SaveChanges()
 
-            Assert.Contains(title, site.Text("/"))
-            Assert.Equal(1, db.Pages.Count(Function(m) m.ControllerName = "home" And m.ActionName = "index"))
+            Dim page = site.Text(path)
+            Assert.Contains("<title>" & title & " - Dalraria Privelix</title>", page)
+            Assert.Contains("<h1>" & title & "</h1>", page)
+            Assert.Equal(1, db.Pages.Count(Function(m) m.ControllerName = controllerName And m.ActionName = actionName))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub MenuAndBreadcrumbsFollowTheSiteMap()
+        Using site As New Site
+            Dim contacts = site.Text("/about/contacts")
+            Assert.Contains("<li class=""dropdown""><a class=""dropdown-toggle"" data-toggle=""dropdown"" href=""#"">О нас", contacts)
+            Assert.Contains("<ul class=""expanded dropdown-menu""><li class=""active""><a href=""/about/contacts"">Контакты</a></li></ul>", contacts)
+            Assert.Contains("<ul class=""breadcrumb""><li><a href=""/"">Главная</a><span class=""divider"">►</span></li>" &
+                            "<li><a href=""/about"">О нас</a><span class=""divider"">►</span></li><li class=""active"">Контакты</li></ul>", contacts)
+
+            Dim home = site.Text("/")
+            Assert.Contains("<li class=""active""><a href=""/"">Главная</a></li>", home)
+            Assert.DoesNotContain("breadcrumb", home)
+        End Using
+    End Sub
+
+    <Fact>
+    Sub SnippetEditedInTheAdminShowsInTheLayout()
+        Using site As New Site, db As New PrivelixContext
+            site.Text("/")
+            Dim footer = db.Snippets.Single(Function(m) m.Name = "footer")
+            site.SignIn()
+            site.Submit("/snippets/admin/edit/" & footer.Id.ToString, "Id", footer.Id.ToString, "Name", "footer",
+                        "Title", "footer", "Text", "<em>Footer text</em>")
+            Assert.Contains("<footer><em>Footer text</em></footer>", site.Text("/about"))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub EditLinkLeadsSignedInUsersToThePageForm()
+        Using site As New Site, db As New PrivelixContext
+            Assert.DoesNotContain("class=""edit""", site.Text("/about/contacts"))
+            Dim id = db.Pages.Single(Function(m) m.ControllerName = "about" And m.ActionName = "contacts").Id
+            site.SignIn()
+            Dim link = Regex.Match(site.Text("/about/contacts"), "<a class=""edit"" href=""([^""]+)""").Groups(1).Value
+            Assert.Equal("/pages/admin/edit/" & id.ToString & "?returnUrl=%2Fabout%2Fcontacts", link, ignoreCase:=True)
+            Assert.Contains("name=""returnUrl"" type=""hidden"" value=""/about/contacts""", site.Text(WebUtility.HtmlDecode(link)))
         End Using
     End Sub
 
