@@ -34,8 +34,29 @@ Public Class Site
     ''' given as name, value, name, value...
     ''' </summary>
     Public Function Submit(ByVal path As String, ByVal ParamArray fields As String()) As HttpResponseMessage
-        Dim token = Regex.Match(Text(path), "name=""__RequestVerificationToken"" type=""hidden"" value=""([^""]+)""").Groups(1).Value
-        Return Post(path, {"__RequestVerificationToken", token}.Concat(fields).ToArray)
+        Return Post(path, {"__RequestVerificationToken", Token(path)}.Concat(fields).ToArray)
+    End Function
+
+    ''' <summary>
+    ''' Like Submit, as multipart/form-data with a file in the field imageFile.
+    ''' </summary>
+    Public Function Upload(ByVal path As String, ByVal file As Byte(), ByVal contentType As String,
+                           ByVal ParamArray fields As String()) As HttpResponseMessage
+        Dim content As New MultipartFormDataContent From {{New StringContent(Token(path)), "__RequestVerificationToken"}}
+        For i = 0 To fields.Length - 1 Step 2
+            content.Add(New StringContent(fields(i + 1)), fields(i))
+        Next
+        Dim image As New ByteArrayContent(file)
+        image.Headers.ContentType = New Headers.MediaTypeHeaderValue(contentType)
+        content.Add(image, "imageFile", "upload")
+        Return client.PostAsync(path, content).Result
+    End Function
+
+    ''' <summary>
+    ''' The anti-forgery token of the form at path.
+    ''' </summary>
+    Public Function Token(ByVal path As String) As String
+        Return Regex.Match(Text(path), "name=""__RequestVerificationToken"" type=""hidden"" value=""([^""]+)""").Groups(1).Value
     End Function
 
     Public Function Post(ByVal path As String, ByVal ParamArray fields As String()) As HttpResponseMessage

@@ -1,0 +1,2 @@
+<h1>@ViewBag.Title</h1>
+@Html.Partial("_List")
