@@ -13,7 +13,7 @@ Namespace News
             ' Double keeps the division below from truncating. For example, 25 items at size 10
             ' give Ceiling(2.5) = 3 pages.
             Dim pageSize As Double = My.Settings.PageSize
-            Dim totalNews As Double = Db.News.Count
+            Dim totalNews As Double = Db.News.Count(Function(m) Not m.Draft)
             ViewBag.Title = "Новости"
             ViewBag.PageIndex = pageIndex
             ViewBag.PageCount = CInt(Math.Ceiling(totalNews / pageSize))
