@@ -4,11 +4,16 @@ Imports System.IO
 Imports System.Net
 
 Public Class NewsTests
+    Implements IDisposable
 
     Private ReadOnly site As New Site
 
     Public Sub New()
         site.SignIn()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        site.Dispose()
     End Sub
 
     Private Shared Function Png(ByVal width As Integer, ByVal height As Integer) As Byte()
