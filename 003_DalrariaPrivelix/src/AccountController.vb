@@ -12,7 +12,6 @@ Public Class AccountController
 
     <AllowAnonymous>
     Function Login(ByVal returnUrl As String) As ActionResult
-        ViewBag.Title = "Вход"
         Return View()
     End Function
 
@@ -26,7 +25,6 @@ Public Class AccountController
             Return RedirectToLocal(returnUrl)
         End If
         ModelState.AddModelError("", "Неверное имя пользователя или пароль.")
-        ViewBag.Title = "Вход"
         Return View()
     End Function
 

@@ -33,6 +33,12 @@ Public Class NewsTests
         Return Guid.Parse(site.Target(response).Split("/"c).Last)
     End Function
 
+    Private Shared Function ThumbnailOf(ByVal id As Guid) As Guid
+        Using db As New PrivelixContext
+            Return db.News.Find(id).ThumbnailId
+        End Using
+    End Function
+
     <Fact>
     Sub ArchiveListsPublishedNewsNewestFirstAndPagesThem()
         Create("Archive older", "2061-02-01")
@@ -81,10 +87,7 @@ Public Class NewsTests
 
     <Fact>
     Sub EachImageSizeIsServedAtItsWidth()
-        Dim thumbnailId As Guid
-        Using db As New PrivelixContext
-            thumbnailId = db.News.Find(Create("Images", "2032-01-01")).ThumbnailId
-        End Using
+        Dim thumbnailId = ThumbnailOf(Create("Images", "2032-01-01"))
 
         For Each size In {("smallimage", 100), ("mediumimage", 400), ("largeimage", 800), ("originalimage", 1000)}
             Dim response = site.Get("/news/archive/" & size.Item1 & "/" & thumbnailId.ToString)
@@ -110,10 +113,7 @@ Public Class NewsTests
     <Fact>
     Sub EditingReplacesTheImageAndReturnsToReturnUrl()
         Dim id = Create("Before edit", "2034-01-01")
-        Dim thumbnailId As Guid
-        Using db As New PrivelixContext
-            thumbnailId = db.News.Find(id).ThumbnailId
-        End Using
+        Dim thumbnailId = ThumbnailOf(id)
 
         Dim saved = site.Upload("/news/admin/edit/" & id.ToString & "?returnUrl=%2Fnews", Png(600, 600), "image/png",
                                 "Id", id.ToString, "ThumbnailId", thumbnailId.ToString, "Title", "After edit",
@@ -128,10 +128,7 @@ Public Class NewsTests
     <Fact>
     Sub DeleteRemovesTheItemAndItsThumbnail()
         Dim id = Create("To delete", "2035-01-01")
-        Dim thumbnailId As Guid
-        Using db As New PrivelixContext
-            thumbnailId = db.News.Find(id).ThumbnailId
-        End Using
+        Dim thumbnailId = ThumbnailOf(id)
 
         ' The delete form is on the edit page.
         Dim deleted = site.Post("/news/admin/delete/" & id.ToString, "__RequestVerificationToken", site.Token("/news/admin/edit/" & id.ToString))

@@ -1,3 +1,6 @@
+@Code
+    ViewBag.Title = "Вход"
+End Code
 <h1>@ViewBag.Title</h1>
 @Using Html.BeginForm()
     @Html.AntiForgeryToken()
