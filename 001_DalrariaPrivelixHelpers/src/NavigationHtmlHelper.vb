@@ -41,7 +41,9 @@ Public Module NavigationHtmlHelper
     ''' Taken from ViewBag.ParentUrl by each public entry that builds markup, and read while the
     ''' lists are built. It lets a page that is not in the site map mark its parent node as the
     ''' current one. Overloads that only pass through leave setting it to the overload they call.
+    ''' Each thread has its own, so requests rendered at the same time don't overwrite each other's.
     ''' </summary>
+    <ThreadStatic>
     Private _parentUrl As String
 
     Public Function Navigation(ByVal helper As HtmlHelper) As MvcHtmlString
@@ -204,7 +206,7 @@ Public Module NavigationHtmlHelper
 
             ' A node is active when it is the site map's current node, or when its URL matches the
             ' ViewBag parent URL.
-            If node.Equals(System.Web.SiteMap.CurrentNode) Or node.Url = _parentUrl Then .AddCssClass(activeClassName)
+            If node.Equals(System.Web.SiteMap.CurrentNode) Or String.Equals(node.Url, _parentUrl) Then .AddCssClass(activeClassName)
 
             ' childLevels is the number of drop-down levels still allowed, and it drops by one per
             ' level. With 1, top items with children become drop-downs and their entries are plain

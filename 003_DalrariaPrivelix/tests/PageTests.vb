@@ -34,6 +34,17 @@ Public Class PageTests
             Dim home = site.Text("/")
             Assert.Contains("<li class=""active""><a href=""/"">Главная</a></li>", home)
             Assert.DoesNotContain("breadcrumb", home)
+
+            ' Pages rendered at the same time each mark their own parent: /news for a year of the archive only.
+            ' Each visitor has a session of its own, since the requests of one session take turns.
+            Dim pages = Enumerable.Range(0, 200).AsParallel.WithDegreeOfParallelism(16).Select(
+                Function(i)
+                    Using visitor As New Site
+                        Return visitor.Text(If(i Mod 2 = 0, "/", "/news/archive/year/2020"))
+                    End Using
+                End Function).ToList
+            Assert.All(pages, Sub(page) Assert.Equal(page.Contains("Архив новостей за 2020 год"),
+                                                     page.Contains("<li class=""active""><a href=""/news"">")))
         End Using
     End Sub
 
