@@ -99,10 +99,10 @@ Public MustInherit Class BaseController
         If IsNothing(bytes) Then Return HttpNotFound()
 
         Dim contentType As String
-        Using memoryStream = New MemoryStream(bytes)
+        Using memoryStream = New MemoryStream(bytes), image = System.Drawing.Image.FromStream(memoryStream, True, True)
             ' The content type comes from the stored bytes, not from what the browser reported on
             ' upload; formats other than PNG, GIF and BMP are served as JPEG.
-            Dim format = System.Drawing.Image.FromStream(memoryStream, True, True).RawFormat
+            Dim format = image.RawFormat
 
             If format.Equals(ImageFormat.Png) Then
                 contentType = "image/png"
@@ -175,11 +175,13 @@ Public MustInherit Class BaseController
         End Select
 
         ' Only added to the context; the caller must call SaveChanges.
-        Dim result = Db.Thumbnails.Add(FillThumbnail(New Thumbnail With {.Id = Guid.NewGuid},
-                                      System.Drawing.Image.FromStream(imageFile.InputStream, True, True),
-                                      format, largeWidth, mediumWidth, smallWidth))
+        Using image = System.Drawing.Image.FromStream(imageFile.InputStream, True, True)
+            Dim result = Db.Thumbnails.Add(FillThumbnail(New Thumbnail With {.Id = Guid.NewGuid},
+                                          image,
+                                          format, largeWidth, mediumWidth, smallWidth))
 
-        Return result.Id
+            Return result.Id
+        End Using
     End Function
 
     'Returns existing thumbnail's id even if updated
@@ -198,20 +200,22 @@ Public MustInherit Class BaseController
                 format = ImageFormat.Bmp
         End Select
 
-        If thumbnailId.Equals(Guid.Empty) Then
-            Dim result = Db.Thumbnails.Add(FillThumbnail(New Thumbnail With {.Id = Guid.NewGuid},
-                                          System.Drawing.Image.FromStream(imageFile.InputStream, True, True),
-                                          format, largeWidth, mediumWidth, smallWidth))
-            Return result.Id
-        Else
-            ' Replaces all four sizes without reading the row first; the row must exist when
-            ' saving and must not already be loaded in this context. The caller must call
-            ' SaveChanges.
-            Db.Entry(FillThumbnail(New Thumbnail With {.Id = thumbnailId},
-                     System.Drawing.Image.FromStream(imageFile.InputStream, True, True),
-                     format, largeWidth, mediumWidth, smallWidth)).State = EntityState.Modified
-            Return thumbnailId
-        End If
+        Using image = System.Drawing.Image.FromStream(imageFile.InputStream, True, True)
+            If thumbnailId.Equals(Guid.Empty) Then
+                Dim result = Db.Thumbnails.Add(FillThumbnail(New Thumbnail With {.Id = Guid.NewGuid},
+                                              image,
+                                              format, largeWidth, mediumWidth, smallWidth))
+                Return result.Id
+            Else
+                ' Replaces all four sizes without reading the row first; the row must exist when
+                ' saving and must not already be loaded in this context. The caller must call
+                ' SaveChanges.
+                Db.Entry(FillThumbnail(New Thumbnail With {.Id = thumbnailId},
+                         image,
+                         format, largeWidth, mediumWidth, smallWidth)).State = EntityState.Modified
+                Return thumbnailId
+            End If
+        End Using
     End Function
 
     Protected Friend Sub DeleteThumbnail(ByVal id As Guid)
