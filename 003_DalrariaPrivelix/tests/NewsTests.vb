@@ -44,11 +44,14 @@ Public Class NewsTests
         Create("Archive older", "2061-02-01")
         Create("Archive newer", "2062-02-01")
         Create("Archive draft", "2063-02-01", draft:=True)
+        ' Fillers bring the published news to whole pages (two or more), so a counted draft would add a page.
+        Dim pageCount As Integer
         Using db As New PrivelixContext
-            For i = 1 To 10
+            For i = 1 To 20 - db.News.Count(Function(m) Not m.Draft) Mod 10
                 db.News.Add(New NewsItem With {.Id = Guid.NewGuid, .Title = "Archive filler", .PublishDate = New Date(2060, 1, i)})
             Next
             db.SaveChanges()
+            pageCount = db.News.Count(Function(m) Not m.Draft) \ 10
         End Using
 
         Dim first = site.Text("/news")
@@ -56,7 +59,8 @@ Public Class NewsTests
         Assert.InRange(first.IndexOf("Archive newer"), 0, first.IndexOf("Archive older"))
         Assert.Contains("href=""/news/archive/year/2062""", first)
         Assert.DoesNotContain("/news/archive/year/2063", first)
-        Assert.Contains("?pageIndex=1", first)
+        Assert.Contains("?pageIndex=" & pageCount - 1 & """", first)
+        Assert.DoesNotContain("?pageIndex=" & pageCount & """", first)
         Assert.Contains("class=""create"" href=""/news/admin/create""", first)
         Assert.Contains("Archive filler", site.Text("/news?pageIndex=1"))
     End Sub
