@@ -13,10 +13,14 @@ Public Class Site
 
     Private ReadOnly client As HttpClient
 
-    Public Sub New()
-        ' Lets a test send 16 requests at the same time (two a host, and a thread a core, otherwise).
+    Shared Sub New()
+        ' Once for the test run: lets a test send 16 requests at the same time (two a host, and a
+        ' thread a core, otherwise).
         ServicePointManager.DefaultConnectionLimit = 16
         Threading.ThreadPool.SetMinThreads(16, 16)
+    End Sub
+
+    Public Sub New()
         client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = False}) With {
             .BaseAddress = New Uri(ConfigurationManager.AppSettings("SiteUrl")),
             .Timeout = TimeSpan.FromMinutes(3)}
