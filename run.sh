@@ -4,8 +4,8 @@
 # ./run.sh start  starts MariaDB and serves the site on http://127.0.0.1:8080 until stopped.
 set -euo pipefail
 root=$(cd "$(dirname "$0")" && pwd)
-site=$root/003_DalrariaPrivelix/src
-tests=$root/003_DalrariaPrivelix/tests
+site=$root/DalrariaPrivelix/src
+tests=$root/DalrariaPrivelix/tests
 export PATH="$root/stubs:$PATH"
 
 install() {
