@@ -222,7 +222,7 @@ Public MustInherit Class BaseController
         Dim model = Db.Thumbnails.Find(id)
         If Not IsNothing(model) Then
             ' Only marked for removal; the caller must call SaveChanges.
-            _Db.Thumbnails.Remove(model)
+            Db.Thumbnails.Remove(model)
         End If
     End Sub
 

@@ -284,18 +284,18 @@ Public Module NavigationHtmlHelper
 
         End If
 
-        Dim ol As TagBuilder = New TagBuilder("ul")
+        Dim ul As TagBuilder = New TagBuilder("ul")
 
-        With ol
+        With ul
 
             .MergeAttributes(New RouteValueDictionary(htmlAttributes))
 
-            .InnerHtml = BuildBreadcrumb(ol, currentNode, divider)
+            .InnerHtml = BuildBreadcrumb(ul, currentNode, divider)
 
         End With
 
         Return _
-            New MvcHtmlString(ol.ToString(TagRenderMode.Normal))
+            New MvcHtmlString(ul.ToString(TagRenderMode.Normal))
 
     End Function
 
@@ -427,7 +427,7 @@ Public Module NavigationHtmlHelper
         With a
             .InnerHtml &= title
             ' The caret is added only for drop-down toggles, after a space following the title.
-            If Not String.IsNullOrEmpty(dataToggle) AndAlso dataToggle.Equals("dropdown") Then
+            If Not String.IsNullOrEmpty(dataToggle) AndAlso dataToggle.Equals(dropdownDataToggleName) Then
                 .InnerHtml &= " " & BuildCaret().ToString(TagRenderMode.Normal)
             End If
         End With
